@@ -1,4 +1,4 @@
-Imports CYLEREN.Numerics
+Imports MathNet.Numerics
 
 ''' <summary>
 ''' Nodes are numbered from 1, and node n sits at row and column n - 1, so node 0 falls outside the
@@ -76,10 +76,15 @@ Public Class AdmittanceMatrix
         Me.At(endNode - 1, startNode - 1, Me.At(endNode - 1, startNode - 1) - admittance)
     End Sub
 
-    Public Sub AddNewNode()
-        Me.InsertRow(Me.RowCount, New LinearAlgebra.Complex32.SparseVector(Me.ColumnCount))
-        Me.InsertRow(Me.Storage.ColumnCount, New LinearAlgebra.Complex32.SparseVector(Me.RowCount))
-    End Sub
+    ''' <summary>
+    ''' A matrix cannot grow in place, so this gives back a new one, one node larger, that keeps
+    ''' the entries.
+    ''' </summary>
+    Public Function AddNewNode() As AdmittanceMatrix
+        Dim larger = Me.InsertRow(Me.RowCount, New LinearAlgebra.Complex32.SparseVector(Me.ColumnCount))
+        larger = larger.InsertColumn(larger.ColumnCount, New LinearAlgebra.Complex32.SparseVector(larger.RowCount))
+        Return New AdmittanceMatrix(larger.Storage)
+    End Function
 
     ''' <summary>
     ''' The off-diagonal entry holds minus the sum of everything stamped between the two nodes.

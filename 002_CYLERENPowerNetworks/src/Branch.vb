@@ -1,4 +1,4 @@
-Imports CYLEREN.Numerics
+Imports MathNet.Numerics
 
 ''' <summary>
 ''' Power System Item

@@ -1,5 +1,5 @@
-Imports CYLEREN.Numerics
-Imports CYLEREN.Numerics.LinearAlgebra.Complex32
+Imports MathNet.Numerics
+Imports MathNet.Numerics.LinearAlgebra.Complex32
 
 
 ''' <summary>

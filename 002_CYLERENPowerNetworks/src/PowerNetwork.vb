@@ -1,6 +1,6 @@
 Imports System.Environment
-Imports CYLEREN.Numerics
-Imports CYLEREN.Numerics.LinearAlgebra.Complex32
+Imports MathNet.Numerics
+Imports MathNet.Numerics.LinearAlgebra.Complex32
 
 Public Class PowerNetwork
     ''' <summary>
@@ -204,7 +204,9 @@ Public Class PowerNetwork
         If _branchs Is Nothing Then
             Return Nothing
         Else
-            _nodes = New List(Of Node)(_nodes)
+            ' Reordering below rebuilds the node list, so the positive order is kept here and put
+            ' back once Z0 is built.
+            Dim nodes As List(Of Node) = _nodes
             Dim z0_branchs As List(Of Branch) = New List(Of Branch)(_branchs)
 
             ' Los transformadores con conexion delta-estrella conectada a tierra ve «deltar» esta (permite las corrientes homopolares, pero producen un cortocircuito)
@@ -230,11 +232,12 @@ Public Class PowerNetwork
                 End If
             Next
 
-            ' Reordering resets Nodes, so afterwards Nodes and every index taken from it follow
-            ' the zero-sequence tree.
+            ' The zero-sequence tree has its own node order, which stays in _z0.Nodes; Nodes keeps
+            ' the order Z1 and Z2 were built in.
             z0_branchs = OrderBranchList(z0_branchs)
 
             _z0.CreateMatrix(z0_branchs, _nodes, SecuenceTypes.Zero)
+            _nodes = nodes
 
             Return _z0
         End If
@@ -243,8 +246,7 @@ Public Class PowerNetwork
     Public Sub CreateMatrix()
         If _branchs Is Nothing Then Return
 
-        ' Z0 must be built last, because its reordering replaces the node list that the positive
-        ' and negative matrices are built from.
+        ' Z0 is built on its own node order (_z0.Nodes); Nodes keeps the order of Z1 and Z2.
         GetMatrixSecPossitive()
         GetMatrixSecNegative()
         GetMatrixSecZero()
@@ -587,7 +589,7 @@ Public Class PowerNetwork
             ' The zero-sequence matrix keeps its own node list, built from a different branch
             ' ordering, so the fault node is looked up there by name and its position may differ
             ' from q.
-            Dim r As Integer = _z0.Nodes.IndexOf(Nodes.Find(Function(x) x.name = Nodes(q).name))
+            Dim r As Integer = _z0.Nodes.FindIndex(Function(x) x.name = Nodes(q).name)
             Dim z00 As Complex32 = Z0.At(r - 1, r - 1)
 
             ' Phase-to-ground: the three sequence networks are in series with 3·Zf, so I0 = I1 =
@@ -643,7 +645,7 @@ Public Class PowerNetwork
     ''' <returns>Matrix of voltage sequence noded</returns>
     Public Function U_Sec_FaultPhaseGND(q As Integer, Zf As Complex32) As DenseMatrix
         Dim iSec As DenseMatrix = I_Sec_FaultPhaseGND(q, Zf)
-        Dim r As Integer = _z0.Nodes.IndexOf(Nodes.Find(Function(x) x.name = Nodes(q).name))
+        Dim r As Integer = _z0.Nodes.FindIndex(Function(x) x.name = Nodes(q).name)
 
         Try
             ' Thevenin view at the fault node: only the positive network holds the source E, so U1
@@ -792,16 +794,17 @@ Public Class PowerNetwork
         Dim z22 As Complex32 = Z2.At(q - 1, q - 1)
 
         Try
-            Dim r As Integer = _z0.Nodes.IndexOf(Nodes.Find(Function(x) x.name = Nodes(q).name))
+            Dim r As Integer = _z0.Nodes.FindIndex(Function(x) x.name = Nodes(q).name)
             Dim z00 As Complex32 = Z0.At(r - 1, r - 1)
 
             ' Phase-to-phase-to-ground: Z1 in series with Z2 in parallel with (Z0 + 3Zf). Example
             ' with all impedances j0.1 and Zf = 0: Z2 || Z0 = j0.05, so I1 = 1/j0.15 = -j6.667.
             Dim iSec1 = E / (z11 + (z22 * (z00 + 3 * Zf)) / (z22 + z00 + 3 * Zf))
 
-            ' The zero-sequence entry is the share Z2/(Z2 + Z0 + 3Zf) of I1 with opposite sign.
-            ' With the example above, I0 = +j3.333.
-            Return DenseMatrix.OfArray(New Complex32(,) {{-iSec1 * (z22 / (z22 + z00 + 3 * Zf))}, {iSec1}, {-iSec1}})
+            ' The zero-sequence entry is the share Z2/(Z2 + Z0 + 3Zf) of I1 with opposite sign, and
+            ' the negative-sequence entry the rest, so that Ia = 0. With the example above, I0 =
+            ' I2 = +j3.333.
+            Return DenseMatrix.OfArray(New Complex32(,) {{-iSec1 * (z22 / (z22 + z00 + 3 * Zf))}, {iSec1}, {-iSec1 * ((z00 + 3 * Zf) / (z22 + z00 + 3 * Zf))}})
         Catch
             ' Used when the zero-sequence entry cannot be read: E/(2·Z1) in the positive sequence
             ' only.
@@ -852,7 +855,7 @@ Public Class PowerNetwork
         Dim iSec As DenseMatrix = I_Sec_FaultPhasePhaseGND(q, Zf)
 
         Try
-            Dim r As Integer = _z0.Nodes.IndexOf(Nodes.Find(Function(x) x.name = Nodes(q).name))
+            Dim r As Integer = _z0.Nodes.FindIndex(Function(x) x.name = Nodes(q).name)
 
             Return DenseMatrix.OfArray(New Complex32(,) {{-Z0.At(r - 1, r - 1) * iSec.At(0, 0)}, {E - Z1.At(q - 1, q - 1) * iSec.At(1, 0)}, {-Z2.At(q - 1, q - 1) * iSec.At(2, 0)}})
         Catch
@@ -891,11 +894,13 @@ Public Class PowerNetwork
     ''' <returns>Machinem of sequences voltages to node</returns>
     Public Function U_Sec_Node(i As Integer, q As Integer, Ia As DenseMatrix) As DenseMatrix
         Try
-            Dim r As Integer = _z0.Nodes.IndexOf(Nodes.Find(Function(x) x.name = Nodes(q).name))
+            Dim r As Integer = _z0.Nodes.FindIndex(Function(x) x.name = Nodes(q).name)
+            Dim s As Integer = _z0.Nodes.FindIndex(Function(x) x.name = Nodes(i).name)
 
             ' Row i - 1 with column q - 1 is the transfer impedance between node i and the fault
-            ' node, so this gives the voltage at node i caused by the injection Ia at q.
-            Return DenseMatrix.OfArray(New Complex32(,) {{-Z0.At(i - 1, r - 1) * Ia.At(0, 0)}, {E - Z1.At(i - 1, q - 1) * Ia.At(1, 0)}, {-Z2.At(i - 1, q - 1) * Ia.At(2, 0)}})
+            ' node, so this gives the voltage at node i caused by the injection Ia at q. In Z0 the
+            ' same two nodes sit at s and r, their places in _z0.Nodes.
+            Return DenseMatrix.OfArray(New Complex32(,) {{-Z0.At(s - 1, r - 1) * Ia.At(0, 0)}, {E - Z1.At(i - 1, q - 1) * Ia.At(1, 0)}, {-Z2.At(i - 1, q - 1) * Ia.At(2, 0)}})
         Catch
             ' If the zero-sequence entry cannot be read, the zero-sequence voltage at node i is
             ' reported as zero.
