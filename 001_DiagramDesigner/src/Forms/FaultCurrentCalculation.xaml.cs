@@ -1,7 +1,8 @@
 namespace DiagramDesigner.Forms {
     using System.Windows;
     using System.Windows.Controls;
-    using CYLEREN.Numerics;
+    using MathNet.Numerics;
+    using Window = System.Windows.Window;
     
     
     /// <summary>
@@ -21,7 +22,7 @@ namespace DiagramDesigner.Forms {
         }
         
         private void btnOK_Click(object sender, RoutedEventArgs e) {
-            Close();
+            DialogResult = true;
         }
         
         /// <summary>

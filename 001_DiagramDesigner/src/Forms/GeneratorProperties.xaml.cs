@@ -1,7 +1,8 @@
 namespace DiagramDesigner.Forms {
     using System.Windows;
     using System.Windows.Controls;
-    using CYLEREN.Numerics;
+    using MathNet.Numerics;
+    using Window = System.Windows.Window;
     using CYLEREN.PowerNetworks;
     
     
@@ -49,13 +50,13 @@ namespace DiagramDesigner.Forms {
         }
         
         /// <summary>
-        /// The new Branch is named after the type, e.g. "Generator", and goes through the setter,
+        /// The new Branch is named after the type, e.g. "PowerGenerator", and goes through the setter,
         /// which refills the text boxes from item.
         /// </summary>
         private void btnOK_Click(object sender, RoutedEventArgs e) {
-            item.PowerItemType = PowerItemTypes.Generator;
+            item.PowerItemType = PowerItemTypes.PowerGenerator;
             SecuenceData = new Branch(item.PowerItemType.ToString(), null, item);
-            Close();
+            DialogResult = true;
         }
         
         private void txtZ1_TextChanged(object sender, TextChangedEventArgs e) {
@@ -64,7 +65,7 @@ namespace DiagramDesigner.Forms {
             // disabled.
             try {
                 if (textbox.Text == null)
-                    item.Z1 = Complex32.Zero(); 
+                    item.Z1 = Complex32.Zero; 
                 else
                     item.Z1 = textbox.Text.ToComplex32();
                 lblErrorZ1.Content = string.Empty;
@@ -81,7 +82,7 @@ namespace DiagramDesigner.Forms {
             TextBox textbox = sender as TextBox;
             try {
                 if (textbox.Text == null)
-                    item.Z2 = Complex32.Zero();
+                    item.Z2 = Complex32.Zero;
                 else
                     item.Z2 = textbox.Text.ToComplex32();
                 lblErrorZ2.Content = string.Empty;
@@ -97,7 +98,7 @@ namespace DiagramDesigner.Forms {
             TextBox textbox = sender as TextBox;
             try {
                 if (textbox.Text == null)
-                    item.Z0 = Complex32.Zero();
+                    item.Z0 = Complex32.Zero;
                 else
                     item.Z0 = textbox.Text.ToComplex32();
                 lblErrorZ0.Content = string.Empty;
@@ -113,7 +114,7 @@ namespace DiagramDesigner.Forms {
             TextBox textbox = sender as TextBox;
             try {
                 if (textbox.Text == null)
-                    item.E = Complex32.Zero();
+                    item.E = Complex32.Zero;
                 else
                     item.E = textbox.Text.ToComplex32();
                 lblErrorE.Content = string.Empty;
@@ -129,7 +130,7 @@ namespace DiagramDesigner.Forms {
             TextBox textbox = sender as TextBox;
             try {
                 if (textbox.Text == null)
-                    item.Zt = Complex32.Zero();
+                    item.Zt = Complex32.Zero;
                 else
                     item.Zt = textbox.Text.ToComplex32();
                 lblErrorZt.Content = string.Empty;

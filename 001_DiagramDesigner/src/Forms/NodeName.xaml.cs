@@ -13,10 +13,10 @@ namespace DiagramDesigner.Forms {
         }
         
         /// <summary>
-        /// Closes without checking the name; any text, even empty, is left in txtName.
+        /// Accepts without checking the name; any text, even empty, is left in txtName.
         /// </summary>
         private void btnOK_Click(object sender, RoutedEventArgs e) {
-            Close();
+            DialogResult = true;
         }
     }
 }

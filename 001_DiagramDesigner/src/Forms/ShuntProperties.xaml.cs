@@ -1,7 +1,8 @@
 namespace DiagramDesigner.Forms {
     using System.Windows;
     using System.Windows.Controls;
-    using CYLEREN.Numerics;
+    using MathNet.Numerics;
+    using Window = System.Windows.Window;
     using CYLEREN.PowerNetworks;
     
     
@@ -38,14 +39,14 @@ namespace DiagramDesigner.Forms {
             // PowerItemType is not set here, so the Branch name comes from whatever type item
             // already has.
             SecuencieData = new Branch(item.PowerItemType.ToString(), null, item);
-            Close();      
+            DialogResult = true;
         }
         
         private void txtZ1_TextChanged(object sender, TextChangedEventArgs e) {
             TextBox textbox = sender as TextBox;
             try {
                 if (textbox.Text == null)
-                    item.Z1 = Complex32.Zero();
+                    item.Z1 = Complex32.Zero;
                 else
                     item.Z1 = textbox.Text.ToComplex32();
                 lblErrorZ1.Content = string.Empty;

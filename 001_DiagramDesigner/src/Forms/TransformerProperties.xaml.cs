@@ -5,7 +5,8 @@ using System.Numerics;
 using CYLEREN.PowerNetworks;
 using System.Windows.Media.Effects;
 using System.Runtime.CompilerServices;
-using CYLEREN.Numerics;
+using MathNet.Numerics;
+using Window = System.Windows.Window;
 
 namespace DiagramDesigner.Forms
 {
@@ -34,7 +35,7 @@ namespace DiagramDesigner.Forms
             // The new Branch wraps the same item the text boxes and combos have been writing to,
             // so the edited values reach the caller through SecuencieData.
             SecuencieData = new Branch(item.PowerItemType.ToString(), null, item);
-            this.Close();
+            this.DialogResult = true;
         }
 
         /// <summary>
@@ -60,14 +61,14 @@ namespace DiagramDesigner.Forms
                 txtZ1.Text = secuenceData.Item.Z1.ToString();
                 txtZt.Text = secuenceData.Item.Zt.ToString();
                 txtZtt.Text = secuenceData.Item.Ztt.ToString();
-                if (item.PowerCnnType1 == PowerConnectionTypes.Y || item.PowerCnnType1 == PowerConnectionTypes.Yg)
+                if (item.PowerCnnType1 == PowerConnectionTypes.wye || item.PowerCnnType1 == PowerConnectionTypes.wye_gnd)
                 {
                     cboCnn1.Items.Add("Estrella.");
                     cboCnn1.Items.Add("Estrella con neutro a tierra.");
                     // Index 0 is "Estrella." and index 1 is the grounded one, yet Y selects index
                     // 1 here; the selection handler maps 0 to Yg and 1 to Y, so the two views must
                     // be kept together.
-                    if (item.PowerCnnType1 == PowerConnectionTypes.Y)
+                    if (item.PowerCnnType1 == PowerConnectionTypes.wye)
                         cboCnn1.SelectedItem = cboCnn1.Items.GetItemAt(1);
                     else
                         cboCnn1.SelectedItem = cboCnn1.Items.GetItemAt(0);
@@ -88,11 +89,11 @@ namespace DiagramDesigner.Forms
                 }
 
                 // Same rules as the first winding, applied to the second one and Ztt.
-                if (item.PowerCnnType2 == PowerConnectionTypes.Y || item.PowerCnnType2 == PowerConnectionTypes.Yg)
+                if (item.PowerCnnType2 == PowerConnectionTypes.wye || item.PowerCnnType2 == PowerConnectionTypes.wye_gnd)
                 {
                     cboCnn2.Items.Add("Estrella.");
                     cboCnn2.Items.Add("Estrella con neutro a tierra.");
-                    if (item.PowerCnnType2 == PowerConnectionTypes.Y)
+                    if (item.PowerCnnType2 == PowerConnectionTypes.wye)
                         cboCnn2.SelectedItem = cboCnn2.Items.GetItemAt(1);
                     else
                         cboCnn2.SelectedItem = cboCnn2.Items.GetItemAt(0);
@@ -132,7 +133,7 @@ namespace DiagramDesigner.Forms
             try
             {
                 if (txt.Text == null)
-                    item.Z1 = Complex32.Zero();
+                    item.Z1 = Complex32.Zero;
                 else
                     item.Z1 = txt.Text.ToComplex32();
 
@@ -160,7 +161,7 @@ namespace DiagramDesigner.Forms
             try
             {
                 if (txt.Text == null)
-                    item.Zt = Complex32.Zero();
+                    item.Zt = Complex32.Zero;
                 else
                     item.Zt = txt.Text.ToComplex32();
                 lblErrorZt.Content = String.Empty;
@@ -181,7 +182,7 @@ namespace DiagramDesigner.Forms
             try
             {
                 if (txt.Text == null)
-                    item.Ztt = Complex32.Zero();
+                    item.Ztt = Complex32.Zero;
                 else
                     item.Ztt = txt.Text.ToComplex32();
                 lblErrorZtt.Content = String.Empty;
@@ -199,20 +200,20 @@ namespace DiagramDesigner.Forms
         {
             // Reads the connection type from SecuencieData.Item, which is the same object as item,
             // so it sees any earlier change made by this handler.
-            if (SecuencieData.Item.PowerCnnType1 != PowerConnectionTypes.D)
+            if (SecuencieData.Item.PowerCnnType1 != PowerConnectionTypes.delta)
             {
                 if (cboCnn1.SelectedIndex == 0)
                 {
-                    item.PowerCnnType1 = PowerConnectionTypes.Yg;
+                    item.PowerCnnType1 = PowerConnectionTypes.wye_gnd;
                     // Setting the text raises txtZt_TextChanged, which stores zero in item.Zt and
                     // clears any error for that field.
-                    txtZt.Text = Complex32.Zero().ToString();
+                    txtZt.Text = Complex32.Zero.ToString();
                     txtZt.IsEnabled = false;
                     lblZt.IsEnabled = false;
                 }
                 else
                 {
-                    item.PowerCnnType1 = PowerConnectionTypes.Y;
+                    item.PowerCnnType1 = PowerConnectionTypes.wye;
                     txtZt.IsEnabled = true;
                     lblZt.IsEnabled = true;
                 }
@@ -224,19 +225,19 @@ namespace DiagramDesigner.Forms
         /// </summary>
         private void cboCnn2_SelectionChanged(object sender, SelectionChangedEventArgs e)
         {
-            if (SecuencieData.Item.PowerCnnType2 != PowerConnectionTypes.D)
+            if (SecuencieData.Item.PowerCnnType2 != PowerConnectionTypes.delta)
             {
                 if (cboCnn2.SelectedIndex == 0)
                 {
-                    item.PowerCnnType2 = PowerConnectionTypes.Yg;
+                    item.PowerCnnType2 = PowerConnectionTypes.wye_gnd;
                     // Also goes through txtZtt_TextChanged, storing zero in item.Ztt.
-                    txtZtt.Text = Complex32.Zero().ToString();
+                    txtZtt.Text = Complex32.Zero.ToString();
                     txtZtt.IsEnabled = false;
                     lblZtt.IsEnabled = false;
                 }
                 else
                 {
-                    item.PowerCnnType2 = PowerConnectionTypes.Y;
+                    item.PowerCnnType2 = PowerConnectionTypes.wye;
                     txtZtt.IsEnabled = true;
                     lblZtt.IsEnabled = true;
                 }

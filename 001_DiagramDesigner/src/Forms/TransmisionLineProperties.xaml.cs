@@ -6,7 +6,8 @@ using System.Numerics;
 using CYLEREN.PowerNetworks;
 using System.Windows.Media.Effects;
 using System.Runtime.CompilerServices;
-using CYLEREN.Numerics;
+using MathNet.Numerics;
+using Window = System.Windows.Window;
 
 namespace DiagramDesigner.Forms
 {
@@ -31,7 +32,7 @@ namespace DiagramDesigner.Forms
             // Unlike the transformer dialog, the branch gets an empty name; it still wraps the
             // edited item.
             SecuencieData = new Branch("", null, item);
-            this.Close();
+            this.DialogResult = true;
         }
 
         /// <summary>
@@ -83,7 +84,7 @@ namespace DiagramDesigner.Forms
                 // Empty text is not null, so it goes to ToComplex32 and is handled by whatever
                 // that returns or throws.
                 if (txt.Text == null)
-                    item.Z1 = Complex32.Zero();
+                    item.Z1 = Complex32.Zero;
                 else
                     item.Z1 = txt.Text.ToComplex32();
                 lblErrorZ1.Content = String.Empty;
@@ -105,7 +106,7 @@ namespace DiagramDesigner.Forms
             try
             {
                 if (txt.Text == null)
-                    item.Z2 = Complex32.Zero();
+                    item.Z2 = Complex32.Zero;
                 else
                     item.Z2 = txt.Text.ToComplex32();
                 lblErrorZ2.Content = String.Empty;
@@ -126,7 +127,7 @@ namespace DiagramDesigner.Forms
             try
             {
                 if (txt.Text == null)
-                    item.Z0 = Complex32.Zero();
+                    item.Z0 = Complex32.Zero;
                 else
                     item.Z0 = txt.Text.ToComplex32();
                 lblErrorZ0.Content = String.Empty;
