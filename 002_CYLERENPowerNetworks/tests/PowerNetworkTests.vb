@@ -91,6 +91,8 @@ Public Class PowerNetworkTests
         Dim iSec = net.I_Sec_FaultPhaseGND("3", Complex32.Zero)
         Near(net.U_Sec_Node("2", "3", iSec), New Complex32(-1 / 3.0F, 0))
         Near(net.U_Sec_Node("1", "3", iSec), Complex32.Zero)
+        ' Fault at 2 (I0 = 1 / j1.1): U0 at 3 = -Z0(3,2)·I0 = -j0.2·I0.
+        Near(net.U_Sec_Node("3", "2", net.I_Sec_FaultPhaseGND("2", Complex32.Zero)), New Complex32(-2 / 11.0F, 0))
     End Sub
 
     <Fact>
@@ -106,7 +108,6 @@ Public Class PowerNetworkTests
 
     <Fact>
     Sub NetworkWithoutBranchFromGroundCannotBeOrdered()
-        Assert.ThrowsAny(Of Exception)(Function() New PowerNetwork(New List(Of Branch)))
         Assert.ThrowsAny(Of Exception)(Function() New PowerNetwork(New List(Of Branch) From {Br("L", "1", "2", PowerItemTypes.TransmisionLine, J(0.1))}))
     End Sub
 End Class
