@@ -158,7 +158,7 @@ Public Class ImpedanceMatrix
         End If
 
         ' A tree branch must end at a node that is not yet in the matrix.
-        If endNode < NodeCount Then
+        If endNode <= NodeCount Then
             Throw New ArgumentException(New String("T"c, NodeCount))
         ElseIf K <= 0 Then
             Throw New ArgumentException("The argument K must be upper than 0")

@@ -492,7 +492,7 @@ Public Class PowerNetwork
         ' Node index 0 is GND, because the tree always starts from a branch leaving GND. GND has
         ' no row in the impedance matrices, so node q sits at row and column q - 1.
         Dim z11 As Complex32 = Z1.At(q - 1, q - 1)
-        Dim iSec As DenseMatrix = DenseMatrix.OfArray(New Complex32(,) {{0}, {1 / (z11 + Zf)}, {0}})
+        Dim iSec As DenseMatrix = DenseMatrix.OfArray(New Complex32(,) {{0}, {E / (z11 + Zf)}, {0}})
 
         Return iSec
     End Function

@@ -28,7 +28,7 @@ Public Class MatrixTests
         Assert.Throws(Of ArgumentException)(Sub() z.AddLinkBranch(one, -1, 1, 2))
         Assert.Throws(Of ArgumentException)(Sub() z.AddLinkBranch(one, 2, 2))
         ' A tree branch must not end at a node already in the matrix.
-        Assert.Throws(Of ArgumentException)(Sub() z.AddTreeBranch(one, 0, 1))
+        Assert.Throws(Of ArgumentException)(Sub() z.AddTreeBranch(one, 0, 2))
     End Sub
 
     <Fact>

@@ -17,9 +17,10 @@ Public Class PowerNetworkTests
     <Fact>
     Sub ThreePhaseFault()
         Dim net = Radial()
-        ' I1 = 1 / (j0.4 + j0.1) = -j2; U = Zf·I.
-        Near(net.I_FaultTriPhase("3", J(0.1)), J(-2), New Complex32(-sqrt3, 1), New Complex32(sqrt3, 1))
-        Near(net.U_FaultTriPhase("3", J(0.1)), New Complex32(0.2, 0), New Complex32(-0.1, -0.1 * sqrt3), New Complex32(-0.1, 0.1 * sqrt3))
+        net.E = New Complex32(2, 0)
+        ' I1 = E / (j0.4 + j0.1) = -j4; U = Zf·I.
+        Near(net.I_FaultTriPhase("3", J(0.1)), J(-4), New Complex32(-2 * sqrt3, 2), New Complex32(2 * sqrt3, 2))
+        Near(net.U_FaultTriPhase("3", J(0.1)), New Complex32(0.4, 0), New Complex32(-0.2, -0.2 * sqrt3), New Complex32(-0.2, 0.2 * sqrt3))
     End Sub
 
     <Fact>

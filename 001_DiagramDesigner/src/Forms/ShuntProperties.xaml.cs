@@ -49,6 +49,8 @@ namespace DiagramDesigner.Forms {
                     item.Z1 = Complex32.Zero;
                 else
                     item.Z1 = textbox.Text.ToComplex32();
+                item.Z2 = item.Z1;
+                item.Z0 = item.Z1;
                 lblErrorZ1.Content = string.Empty;
                 z1 = true;
             } catch {

@@ -63,11 +63,10 @@ namespace DiagramDesigner.Forms
                 txtZtt.Text = secuenceData.Item.Ztt.ToString();
                 if (item.PowerCnnType1 == PowerConnectionTypes.wye || item.PowerCnnType1 == PowerConnectionTypes.wye_gnd)
                 {
-                    cboCnn1.Items.Add("Estrella.");
                     cboCnn1.Items.Add("Estrella con neutro a tierra.");
-                    // Index 0 is "Estrella." and index 1 is the grounded one, yet Y selects index
-                    // 1 here; the selection handler maps 0 to Yg and 1 to Y, so the two views must
-                    // be kept together.
+                    cboCnn1.Items.Add("Estrella.");
+                    // Index 0 is the grounded wye and index 1 the plain one, as the selection
+                    // handler maps 0 to wye_gnd and 1 to wye, so the two views must be kept together.
                     if (item.PowerCnnType1 == PowerConnectionTypes.wye)
                         cboCnn1.SelectedItem = cboCnn1.Items.GetItemAt(1);
                     else
@@ -91,8 +90,8 @@ namespace DiagramDesigner.Forms
                 // Same rules as the first winding, applied to the second one and Ztt.
                 if (item.PowerCnnType2 == PowerConnectionTypes.wye || item.PowerCnnType2 == PowerConnectionTypes.wye_gnd)
                 {
-                    cboCnn2.Items.Add("Estrella.");
                     cboCnn2.Items.Add("Estrella con neutro a tierra.");
+                    cboCnn2.Items.Add("Estrella.");
                     if (item.PowerCnnType2 == PowerConnectionTypes.wye)
                         cboCnn2.SelectedItem = cboCnn2.Items.GetItemAt(1);
                     else
