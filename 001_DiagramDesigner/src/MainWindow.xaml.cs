@@ -56,7 +56,7 @@ namespace DiagramDesigner {
             Node? node = AskNode("Nodo del generador (el otro es GND)");
             if (node == null) return;
             GeneratorProperties dialog = new GeneratorProperties { win = this };
-            dialog.SecuenceData = NewData(PowerItemTypes.PowerGenerator);
+            dialog.SecuenceData = new Branch("", null, new PowerItem { PowerItemType = PowerItemTypes.PowerGenerator, E = Complex32.One });
             if (ShowProperties(dialog)) AddBranch(dialog.SecuenceData, Node.GND(), node.Value);
         }
         
@@ -95,6 +95,9 @@ namespace DiagramDesigner {
             try {
                 PowerNetwork network = new PowerNetwork(branchs);
                 network.CreateMatrix();
+                // The first generator's E is the prefault voltage; without one E stays 1.
+                Predicate<Branch> generator = b => b.Item.PowerItemType == PowerItemTypes.PowerGenerator;
+                if (branchs.Exists(generator)) network.E = branchs.Find(generator).Item.E;
                 
                 FaultCurrentCalculation dialog = new FaultCurrentCalculation { Owner = this };
                 dialog.cboFault.ItemsSource = Enum.GetValues(typeof(FaultTypes));
