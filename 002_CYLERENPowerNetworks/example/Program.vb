@@ -5,7 +5,7 @@ Imports MathNet.Numerics
 Module Program
     Sub Main()
         Dim generator As New PowerItem With {.PowerItemType = PowerItemTypes.PowerGenerator, .Z1 = New Complex32(0, 0.1F), .Z2 = New Complex32(0, 0.1F), .Z0 = New Complex32(0, 0.05F)}
-        Dim transformer As New PowerItem With {.PowerItemType = PowerItemTypes.PowerTransformer, .PowerCnnType1 = PowerConnectionTypes.delta, .PowerCnnType2 = PowerConnectionTypes.wye_gnd, .Z1 = New Complex32(0, 0.1F)}
+        Dim transformer As New PowerItem With {.PowerItemType = PowerItemTypes.PowerTransformer, .PowerCnnType1 = PowerConnectionTypes.delta, .PowerCnnType2 = PowerConnectionTypes.wye_gnd, .Z1 = New Complex32(0, 0.1F), .Z0 = New Complex32(0, 0.1F)}
         Dim line As New PowerItem With {.PowerItemType = PowerItemTypes.TransmisionLine, .Z1 = New Complex32(0, 0.2F), .Z2 = New Complex32(0, 0.2F), .Z0 = New Complex32(0, 0.6F)}
         Dim n1 As New Node("1"), n2 As New Node("2"), n3 As New Node("3")
 

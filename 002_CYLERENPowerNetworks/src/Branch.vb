@@ -101,9 +101,9 @@ Public Structure Branch
                             Case PowerConnectionTypes.delta
                                 Select Case Me.Item.PowerCnnType2
                                     Case PowerConnectionTypes.wye_gnd
-                                        ' This case builds on Z1 rather than Z0 and triples only
-                                        ' the second winding's Ztt.
-                                        result = Tuple.Create(Me.Item.Z1 + 3 * Me.Item.Ztt, 1.0F)
+                                        ' Mirrors wye_gnd/delta: only the second winding's Ztt is
+                                        ' tripled.
+                                        result = Tuple.Create(Me.Item.Z0 + 3 * Me.Item.Ztt, 1.0F)
                                     Case PowerConnectionTypes.wye
                                         result = Nothing
                                     Case PowerConnectionTypes.delta

@@ -24,6 +24,10 @@ Public Class ImpedanceMatrix
     ''' or link.
     ''' </summary>
     Private Property nodes_aux As New List(Of Node)
+    ''' <summary>
+    ''' Branches whose two ends were not yet placed when they came.
+    ''' </summary>
+    Private Property pending As New List(Of Tuple(Of Complex32, Single, Tuple(Of Integer, Integer)))
     Public ReadOnly Property BranchCount As Integer
         Get
             Return Branchs.Count
@@ -52,6 +56,7 @@ Public Class ImpedanceMatrix
             For Each branch In branchs
                 Call AddBranchToImpedanceMatrix(branch)
             Next
+            Call OrderNodes()
         End If
     End Sub
 
@@ -84,8 +89,13 @@ Public Class ImpedanceMatrix
                 If branchs_aux.Exists(Function(x) x.Item1 = n1 AndAlso x.Item2 = n2) Then
                     Dim impedance_aux = branchs_aux.Find(Function(x) x.Item1 = n1 AndAlso x.Item2 = n2)
                     Dim lin As Integer = branchs_aux.IndexOf(impedance_aux)
-                    Dim impV As Complex32 = impedance_aux.Item3.Item1 * branch_aux.Item1 / (impedance_aux.Item3.Item1 + branch_aux.Item1)
-                    branchs_aux.Item(lin) = Tuple.Create(Of Integer, Integer, Tuple(Of Complex32, Single))(n1, n2, Tuple.Create(Of Complex32, Single)(impV, impedance_aux.Item3.Item2))
+                    If impedance_aux.Item3 Is Nothing OrElse branch_aux Is Nothing Then
+                        ' An open branch (Nothing) in parallel leaves the other one as it is.
+                        branchs_aux.Item(lin) = Tuple.Create(Of Integer, Integer, Tuple(Of Complex32, Single))(n1, n2, If(branch_aux, impedance_aux.Item3))
+                    Else
+                        Dim impV As Complex32 = impedance_aux.Item3.Item1 * branch_aux.Item1 / (impedance_aux.Item3.Item1 + branch_aux.Item1)
+                        branchs_aux.Item(lin) = Tuple.Create(Of Integer, Integer, Tuple(Of Complex32, Single))(n1, n2, Tuple.Create(Of Complex32, Single)(impV, impedance_aux.Item3.Item2))
+                    End If
                 Else
                     branchs_aux.Add(Tuple.Create(Of Integer, Integer, Tuple(Of Complex32, Single))(n1, n2, branch_aux))
                 End If
@@ -95,6 +105,7 @@ Public Class ImpedanceMatrix
                     Call AddBranchToImpedanceMatrix(Tuple.Create(Of Complex32, Single, Tuple(Of Integer, Integer))(item.Item3.Item1, item.Item3.Item2, Tuple.Create(Of Integer, Integer)(item.Item1, item.Item2)))
                 End If
             Next
+            Call OrderNodes()
         End If
         Return Matrix
     End Function
@@ -107,7 +118,7 @@ Public Class ImpedanceMatrix
         If ExistsNode(node1) AndAlso ExistsNode(node2) Then
             nodes_aux(nodes_aux.IndexOf(FindNode(node1))) = node1
             nodes_aux(nodes_aux.IndexOf(FindNode(node2))) = node2
-            AddLinkBranch(branch)
+            AddLinkBranch(branch.Item1, branch.Item2, Math.Min(Place(node1), Place(node2)), Math.Max(Place(node1), Place(node2)))
         ElseIf (Not ExistsNode(node1) AndAlso ExistsNode(node2)) OrElse (ExistsNode(node1) AndAlso Not ExistsNode(node2)) OrElse (Not node1.Equals(node2) AndAlso (node1.name = Node.GND.name OrElse node2.name = Node.GND.name)) Then
             If ExistsNode(node1) Then
                 nodes_aux(nodes_aux.IndexOf(FindNode(node1))) = node1
@@ -119,9 +130,34 @@ Public Class ImpedanceMatrix
                 nodes_aux.Add(node1)
                 nodes_aux.Add(node2)
             End If
-            AddTreeBranch(branch)
+            AddTreeBranch(branch.Item1, branch.Item2, Place(node1), Place(node2))
+            ' A branch held back below may now have a placed end.
+            For Each waiting In pending.ToArray()
+                If pending.Remove(waiting) Then AddBranchToImpedanceMatrix(waiting)
+            Next
+        Else
+            ' Neither end is placed yet, so the branch waits until a later one places an end.
+            pending.Add(branch)
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' The matrix grows in the order nodes are placed, so a node's row and column (plus one) is
+    ''' its place among the placed nodes; the reference, GND, is 0.
+    ''' </summary>
+    Private Function Place(node As Node) As Integer
+        Return If(node.name = Node.GND.name, 0, nodes_aux.FindAll(Function(x) x.name <> Node.GND.name).FindIndex(Function(x) x.name = node.name) + 1)
+    End Function
+
+    ''' <summary>
+    ''' Puts the node list in the order of the matrix rows, so node n is again at index n - 1; nodes
+    ''' never placed go last.
+    ''' </summary>
+    Private Sub OrderNodes()
+        Dim ordered = Nodes.OrderBy(Function(x) If(ExistsNode(x), Place(x), Integer.MaxValue)).ToList()
+        Nodes.Clear()
+        Nodes.AddRange(ordered)
     End Sub
 
     Private Function ExistsNode(node As Node) As Boolean
@@ -212,12 +248,13 @@ Public Class ImpedanceMatrix
         Dim ZK As DenseMatrix = DenseMatrix.Create(Matrix.RowCount, 1, Complex32.Zero)
 
         For i As Integer = 0 To Matrix.RowCount - 1
-            Call ZK.At(i, 0, (K * Matrix.At(i, startNode - 1)) - Matrix.At(i, endNode - 1))
+            ' The reference, node 0, has no column: its entries are zero.
+            Call ZK.At(i, 0, (K * If(startNode = 0, Complex32.Zero, Matrix.At(i, startNode - 1))) - Matrix.At(i, endNode - 1))
         Next
 
         ' With Z = diag(1,1), z = 1 and K = 1: ZK = (1,−1) and impP = 3, so Z11 becomes 2/3 and
         ' Z12 becomes 1/3.
-        Dim impP As Complex32 = K * ZK.At(startNode - 1, 0) - ZK.At(endNode - 1, 0) + K * K * impedance
+        Dim impP As Complex32 = K * If(startNode = 0, Complex32.Zero, ZK.At(startNode - 1, 0)) - ZK.At(endNode - 1, 0) + K * K * impedance
 
         Dim X As DenseMatrix = Matrix.Build.SameAs(Matrix)
 

@@ -806,11 +806,9 @@ Public Class PowerNetwork
             ' I2 = +j3.333.
             Return DenseMatrix.OfArray(New Complex32(,) {{-iSec1 * (z22 / (z22 + z00 + 3 * Zf))}, {iSec1}, {-iSec1 * ((z00 + 3 * Zf) / (z22 + z00 + 3 * Zf))}})
         Catch
-            ' Used when the zero-sequence entry cannot be read: E/(2·Z1) in the positive sequence
-            ' only.
-            Dim iSec1 = E / (2 * z11)
-
-            Return DenseMatrix.OfArray(New Complex32(,) {{Complex32.Zero}, {iSec1}, {Complex32.Zero}})
+            ' Used when the zero-sequence entry cannot be read: with no zero-sequence path no
+            ' current reaches ground, so the fault is the bolted phase-to-phase one.
+            Return I_Sec_FaultPhasePhase(q, Complex32.Zero)
         End Try
     End Function
 
@@ -952,9 +950,8 @@ Public Class PowerNetwork
         ' Index 0 is GND, which has no matrix row, so its sequence voltages are taken as zero.
         Dim uSecI As DenseMatrix = If(i = 0, DenseMatrix.OfArray(New Complex32(,) {{Complex32.Zero}, {Complex32.Zero}, {Complex32.Zero}}), U_Sec_Node(i, q, Ia))
         Dim uSecJ As DenseMatrix = U_Sec_Node(j, q, Ia)
-        ' Only a branch stored with i as its first node and j as its second is found; the reversed
-        ' direction is not matched.
-        Dim branchs = GetSecBranchs(FindBranch(Me.Nodes(i), Nodes(j)))
+        ' The branch is found whichever of its nodes is stored first; the flow is from i to j.
+        Dim branchs = GetSecBranchs(If(ExistsBranch(Nodes(i), Nodes(j)), FindBranch(Me.Nodes(i), Nodes(j)), FindBranch(Nodes(j), Nodes(i))))
         Dim iSecFlow(2, 0) As Complex32
 
         ' Branch current per sequence is (Ui - Uj)/z. A branch with no zero-sequence impedance

@@ -17,7 +17,7 @@ Public Class BranchTests
         Near(J(0.1), Trafo(PowerConnectionTypes.delta, PowerConnectionTypes.wye_gnd).GetBranch_SecNegative.Item1)
         Near(J(0.29), Trafo(PowerConnectionTypes.wye_gnd, PowerConnectionTypes.wye_gnd).GetBranch_SecZero.Item1)
         Near(J(0.23), Trafo(PowerConnectionTypes.wye_gnd, PowerConnectionTypes.delta).GetBranch_SecZero.Item1)
-        Near(J(0.16), Trafo(PowerConnectionTypes.delta, PowerConnectionTypes.wye_gnd).GetBranch_SecZero.Item1)
+        Near(J(0.26), Trafo(PowerConnectionTypes.delta, PowerConnectionTypes.wye_gnd).GetBranch_SecZero.Item1)
         Assert.Null(Trafo(PowerConnectionTypes.wye_gnd, PowerConnectionTypes.wye).GetBranch_SecZero)
         Assert.Null(Trafo(PowerConnectionTypes.wye, PowerConnectionTypes.wye_gnd).GetBranch_SecZero)
         Assert.Null(Trafo(PowerConnectionTypes.delta, PowerConnectionTypes.delta).GetBranch_SecZero)

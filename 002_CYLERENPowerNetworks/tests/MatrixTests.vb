@@ -18,6 +18,9 @@ Public Class MatrixTests
         Dim k As New ImpedanceMatrix(New Complex32(0.2, 0))
         k.AddTreeBranch(New Complex32(0.1, 0), 2, 1, 2)
         Near(New Complex32(1.2, 0), k.Matrix(1, 1)) : Near(New Complex32(0.4, 0), k.Matrix(0, 1))
+        ' A second branch from the reference to node 1 is a link: Z - Z(:,1)·Z(1,:) / (Z11 + z).
+        k.AddLinkBranch(New Complex32(0.2, 0), 0, 1)
+        Near(New Complex32(0.1, 0), k.Matrix(0, 0)) : Near(New Complex32(0.2, 0), k.Matrix(0, 1)) : Near(New Complex32(0.8, 0), k.Matrix(1, 1))
     End Sub
 
     <Fact>

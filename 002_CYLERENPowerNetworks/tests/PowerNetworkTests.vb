@@ -58,6 +58,8 @@ Public Class PowerNetworkTests
         Near(net.U_Node("2", "3", iSec), New Complex32(5 / 9.0F, 0))
         ' Each of the two equal lines carries half of the fault current.
         Near(net.I_Node("2", "3", "3", iSec), J(-5 / 6.0F), Complex32.Zero, Complex32.Zero)
+        ' T is stored as 1-2; asked from 2 to 1, the whole fault current comes out negated.
+        Near(net.I_Node("2", "1", "3", iSec), J(5 / 3.0F), Complex32.Zero, Complex32.Zero)
     End Sub
 
     <Fact>
@@ -98,13 +100,32 @@ Public Class PowerNetworkTests
 
     <Fact>
     Sub PhaseToGroundWithoutZeroSequencePathGivesNoCurrent()
-        ' A wye/wye transformer passes no zero-sequence current, so node 2 has no row in Z0.
+        ' Two parallel wye/wye transformers pass no zero-sequence current, so node 2 has no row in Z0.
         Dim net As New PowerNetwork(New List(Of Branch) From {
             Br("G", "GND", "1", PowerItemTypes.PowerGenerator, J(0.1), J(0.1), J(0.05)),
-            Br("T", "1", "2", PowerItemTypes.PowerTransformer, J(0.1), cnn1:=PowerConnectionTypes.wye, cnn2:=PowerConnectionTypes.wye)})
+            Br("T", "1", "2", PowerItemTypes.PowerTransformer, J(0.1), cnn1:=PowerConnectionTypes.wye, cnn2:=PowerConnectionTypes.wye),
+            Br("T2", "1", "2", PowerItemTypes.PowerTransformer, J(0.1), cnn1:=PowerConnectionTypes.wye, cnn2:=PowerConnectionTypes.wye)})
         net.CreateMatrix()
         Near(net.I_FaultPhaseGND("2", Complex32.Zero), Complex32.Zero, Complex32.Zero, Complex32.Zero)
         Near(net.I_FaultPhaseGND("1", Complex32.Zero), J(-12))
+        ' Phase-phase-ground at 2 is then phase-to-phase: I1 = -I2 = 1 / (j0.15 + j0.15).
+        Near(net.I_Sec_FaultPhasePhaseGND("2", Complex32.Zero), Complex32.Zero, J(-10 / 3.0F), J(10 / 3.0F))
+    End Sub
+
+    <Fact>
+    Sub ZeroSequenceTreeGoesOnPastATransformerThatBlocksIt()
+        ' The delta/wye transformer cuts Z0 at 1-2, so 2-3 comes before any of its ends is placed,
+        ' and 4 is placed before 2 and 3. Z1 at 2 = j0.2 || j0.4, at 3 = j0.3 || j0.3; Z0 at 2 = j0.7,
+        ' at 3 = j0.4.
+        Dim net As New PowerNetwork(New List(Of Branch) From {
+            Br("G1", "GND", "1", PowerItemTypes.PowerGenerator, J(0.1), J(0.1), J(0.05)),
+            Br("T", "1", "2", PowerItemTypes.PowerTransformer, J(0.1), cnn1:=PowerConnectionTypes.delta, cnn2:=PowerConnectionTypes.wye),
+            Br("L23", "2", "3", PowerItemTypes.TransmisionLine, J(0.1), J(0.1), J(0.3)),
+            Br("L34", "3", "4", PowerItemTypes.TransmisionLine, J(0.1), J(0.1), J(0.3)),
+            Br("G4", "GND", "4", PowerItemTypes.PowerGenerator, J(0.2), J(0.2), J(0.1))})
+        net.CreateMatrix()
+        Near(net.I_FaultPhaseGND("2", Complex32.Zero), J(-90 / 29.0F))
+        Near(net.I_FaultPhaseGND("3", Complex32.Zero), J(-30 / 7.0F))
     End Sub
 
     <Fact>

@@ -23,7 +23,7 @@ Module TestNetworks
             Br("L1", "2", "3", PowerItemTypes.TransmisionLine, J(0.4), J(0.4), J(1.2)),
             Br("G", "GND", "1", PowerItemTypes.PowerGenerator, J(0.1), J(0.1), J(0.05), J(0.05)),
             Br("L2", "3", "2", PowerItemTypes.TransmisionLine, J(0.4), J(0.4), J(1.2)),
-            Br("T", "1", "2", PowerItemTypes.PowerTransformer, J(0.1), ztt:=J(0.1), cnn1:=PowerConnectionTypes.delta, cnn2:=PowerConnectionTypes.wye_gnd)})
+            Br("T", "1", "2", PowerItemTypes.PowerTransformer, J(0.1), z0:=J(0.1), ztt:=J(0.1), cnn1:=PowerConnectionTypes.delta, cnn2:=PowerConnectionTypes.wye_gnd)})
         net.CreateMatrix()
         Return net
     End Function
