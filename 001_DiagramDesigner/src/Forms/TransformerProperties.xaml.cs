@@ -201,9 +201,9 @@ namespace DiagramDesigner.Forms
             // so it sees any earlier change made by this handler.
             if (SecuencieData.Item.PowerCnnType1 != PowerConnectionTypes.delta)
             {
-                if (cboCnn1.SelectedIndex == 0)
+                if (cboCnn1.SelectedIndex == 1)
                 {
-                    item.PowerCnnType1 = PowerConnectionTypes.wye_gnd;
+                    item.PowerCnnType1 = PowerConnectionTypes.wye;
                     // Setting the text raises txtZt_TextChanged, which stores zero in item.Zt and
                     // clears any error for that field.
                     txtZt.Text = Complex32.Zero.ToString();
@@ -212,7 +212,7 @@ namespace DiagramDesigner.Forms
                 }
                 else
                 {
-                    item.PowerCnnType1 = PowerConnectionTypes.wye;
+                    item.PowerCnnType1 = PowerConnectionTypes.wye_gnd;
                     txtZt.IsEnabled = true;
                     lblZt.IsEnabled = true;
                 }
@@ -226,9 +226,9 @@ namespace DiagramDesigner.Forms
         {
             if (SecuencieData.Item.PowerCnnType2 != PowerConnectionTypes.delta)
             {
-                if (cboCnn2.SelectedIndex == 0)
+                if (cboCnn2.SelectedIndex == 1)
                 {
-                    item.PowerCnnType2 = PowerConnectionTypes.wye_gnd;
+                    item.PowerCnnType2 = PowerConnectionTypes.wye;
                     // Also goes through txtZtt_TextChanged, storing zero in item.Ztt.
                     txtZtt.Text = Complex32.Zero.ToString();
                     txtZtt.IsEnabled = false;
@@ -236,7 +236,7 @@ namespace DiagramDesigner.Forms
                 }
                 else
                 {
-                    item.PowerCnnType2 = PowerConnectionTypes.wye;
+                    item.PowerCnnType2 = PowerConnectionTypes.wye_gnd;
                     txtZtt.IsEnabled = true;
                     lblZtt.IsEnabled = true;
                 }
