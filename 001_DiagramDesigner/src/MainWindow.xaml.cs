@@ -66,8 +66,8 @@ namespace DiagramDesigner {
             if (node2 == null) return;
             TransformerProperties dialog = new TransformerProperties { win = this };
             // Dyn: delta on the first winding, grounded wye on the second.
-            dialog.SecuencieData = new Branch("", null, new PowerItem { PowerItemType = PowerItemTypes.PowerTransformer, PowerCnnType1 = PowerConnectionTypes.delta, PowerCnnType2 = PowerConnectionTypes.wye_gnd });
-            if (ShowProperties(dialog)) AddBranch(dialog.SecuencieData, node1.Value, node2.Value);
+            dialog.SecuenceData = new Branch("", null, new PowerItem { PowerItemType = PowerItemTypes.PowerTransformer, PowerCnnType1 = PowerConnectionTypes.delta, PowerCnnType2 = PowerConnectionTypes.wye_gnd });
+            if (ShowProperties(dialog)) AddBranch(dialog.SecuenceData, node1.Value, node2.Value);
         }
         
         private void btnLine_Click(object sender, RoutedEventArgs e) {
@@ -75,16 +75,16 @@ namespace DiagramDesigner {
             Node? node2 = node1 == null ? null : AskNode("Nodo 2 de la línea");
             if (node2 == null) return;
             TransmisionLineProperties dialog = new TransmisionLineProperties { win = this };
-            dialog.SecuencieData = NewData(PowerItemTypes.TransmisionLine);
-            if (ShowProperties(dialog)) AddBranch(dialog.SecuencieData, node1.Value, node2.Value);
+            dialog.SecuenceData = NewData(PowerItemTypes.TransmisionLine);
+            if (ShowProperties(dialog)) AddBranch(dialog.SecuenceData, node1.Value, node2.Value);
         }
         
         private void btnShunt_Click(object sender, RoutedEventArgs e) {
             Node? node = AskNode("Nodo del shunt (el otro es GND)");
             if (node == null) return;
             ShuntProperties dialog = new ShuntProperties { win = this };
-            dialog.SecuencieData = NewData(PowerItemTypes.Shunt);
-            if (ShowProperties(dialog)) AddBranch(dialog.SecuencieData, Node.GND(), node.Value);
+            dialog.SecuenceData = NewData(PowerItemTypes.Shunt);
+            if (ShowProperties(dialog)) AddBranch(dialog.SecuenceData, Node.GND(), node.Value);
         }
         
         /// <summary>

@@ -20,7 +20,7 @@ namespace DiagramDesigner.Forms {
         /// Value must not be null; item is replaced before txtZ1 is filled, because that raises
         /// TextChanged and the handler writes into item.
         /// </summary>
-        public Branch SecuencieData {
+        public Branch SecuenceData {
             get { return secuenceData; }
             set {
                 secuenceData = value;
@@ -38,7 +38,7 @@ namespace DiagramDesigner.Forms {
         private void btnOK_Click(object sender, RoutedEventArgs e) {
             // PowerItemType is not set here, so the Branch name comes from whatever type item
             // already has.
-            SecuencieData = new Branch(item.PowerItemType.ToString(), null, item);
+            SecuenceData = new Branch(item.PowerItemType.ToString(), null, item);
             DialogResult = true;
         }
         

@@ -16,8 +16,8 @@ namespace DiagramDesigner.Forms
     public partial class TransformerProperties : Window
     {
         /// <summary>
-        /// Fill SecuencieData after construction; until then item is a blank PowerItem and the
-        /// combo handlers would read a null SecuencieData.
+        /// Fill SecuenceData after construction; until then item is a blank PowerItem and the
+        /// combo handlers would read a null SecuenceData.
         /// </summary>
         public TransformerProperties()
         {
@@ -33,8 +33,8 @@ namespace DiagramDesigner.Forms
         private void btnOK_Click(object sender, RoutedEventArgs e)
         {
             // The new Branch wraps the same item the text boxes and combos have been writing to,
-            // so the edited values reach the caller through SecuencieData.
-            SecuencieData = new Branch(item.PowerItemType.ToString(), null, item);
+            // so the edited values reach the caller through SecuenceData.
+            SecuenceData = new Branch(item.PowerItemType.ToString(), null, item);
             this.DialogResult = true;
         }
 
@@ -46,9 +46,9 @@ namespace DiagramDesigner.Forms
         private Branch secuenceData;
         /// <summary>
         /// The setter swaps item for the incoming Branch's Item before filling the boxes, so every
-        /// TextChanged raised here writes into that object, not a copy.
+        /// TextChanged raised here writes into item, a copy of that Item.
         /// </summary>
-        public Branch SecuencieData
+        public Branch SecuenceData
         {
             get { return this.secuenceData; }
             set
@@ -73,7 +73,6 @@ namespace DiagramDesigner.Forms
                         cboCnn1.SelectedItem = cboCnn1.Items.GetItemAt(0);
 
                     cboCnn1.IsEnabled = true;
-                    txtZt.IsEnabled = true;
                     txtZt.IsEnabled = true;
                 }
                 else
@@ -197,9 +196,9 @@ namespace DiagramDesigner.Forms
 
         private void cboCnn1_SelectionChanged(object sender, SelectionChangedEventArgs e)
         {
-            // Reads the connection type from SecuencieData.Item, which is the same object as item,
-            // so it sees any earlier change made by this handler.
-            if (SecuencieData.Item.PowerCnnType1 != PowerConnectionTypes.delta)
+            // Reads the connection type the dialog opened with: PowerItem is a Structure, so
+            // SecuenceData.Item is a copy that this handler's changes to item do not reach.
+            if (SecuenceData.Item.PowerCnnType1 != PowerConnectionTypes.delta)
             {
                 if (cboCnn1.SelectedIndex == 1)
                 {
@@ -224,7 +223,7 @@ namespace DiagramDesigner.Forms
         /// </summary>
         private void cboCnn2_SelectionChanged(object sender, SelectionChangedEventArgs e)
         {
-            if (SecuencieData.Item.PowerCnnType2 != PowerConnectionTypes.delta)
+            if (SecuenceData.Item.PowerCnnType2 != PowerConnectionTypes.delta)
             {
                 if (cboCnn2.SelectedIndex == 1)
                 {

@@ -31,7 +31,7 @@ namespace DiagramDesigner.Forms
         {
             // Unlike the transformer dialog, the branch gets an empty name; it still wraps the
             // edited item.
-            SecuencieData = new Branch("", null, item);
+            SecuenceData = new Branch("", null, item);
             this.DialogResult = true;
         }
 
@@ -51,9 +51,9 @@ namespace DiagramDesigner.Forms
         private Branch secuenceData;
         /// <summary>
         /// Replaces item with the incoming Branch's Item, so the TextChanged handlers fired by the
-        /// three assignments below write into that object.
+        /// three assignments below write into item, a copy of that Item.
         /// </summary>
-        public Branch SecuencieData
+        public Branch SecuenceData
         {
             get { return this.secuenceData; }
             set
