@@ -96,21 +96,21 @@ Public Class PowerNetwork
 
         Dim nextNodes As New List(Of String)
         While remainingList.Count <> 0
-            Dim follwingNode = ""
+            Dim followingNode = ""
             ' Branches are matched by node name, in either direction.
             Dim availableBranchs = remainingList.FindAll(Function(x) x.Nodes.Item1.name = lastNode Or x.Nodes.Item2.name = lastNode)
             Dim branchGND As Branch = Nothing
             For Each branch In availableBranchs
-                follwingNode = If(branch.Nodes.Item1.name = lastNode, branch.Nodes.Item2.name, branch.Nodes.Item1.name)
-                ' currentNode is the far end of the branch, the one named follwingNode.
-                Dim currentNode = If(branch.Nodes.Item1.name = follwingNode, branch.Nodes.Item1, branch.Nodes.Item2)
+                followingNode = If(branch.Nodes.Item1.name = lastNode, branch.Nodes.Item2.name, branch.Nodes.Item1.name)
+                ' currentNode is the far end of the branch, the one named followingNode.
+                Dim currentNode = If(branch.Nodes.Item1.name = followingNode, branch.Nodes.Item1, branch.Nodes.Item2)
 
                 ' Skipped when the branch itself starts at GND.
                 If branch.Nodes.Item1.name <> "GND" Then
                     ' A GND branch ending at the far node is placed in the list just before the
                     ' branch that reaches that node.
-                    If remainingList.Exists(Function(x) x.Nodes.Item1.name = "GND" AndAlso x.Nodes.Item2.name = follwingNode) Then
-                        branchGND = remainingList.Find(Function(x) x.Nodes.Item1.name = "GND" AndAlso x.Nodes.Item2.name = follwingNode) ' Phase branch connected to gnd
+                    If remainingList.Exists(Function(x) x.Nodes.Item1.name = "GND" AndAlso x.Nodes.Item2.name = followingNode) Then
+                        branchGND = remainingList.Find(Function(x) x.Nodes.Item1.name = "GND" AndAlso x.Nodes.Item2.name = followingNode) ' Phase branch connected to gnd
                         branchList.Add(branchGND)
                         remainingList.Remove(branchGND)
                     End If
@@ -124,13 +124,13 @@ Public Class PowerNetwork
 
                 ' nextNodes is a stack of visited nodes whose branches may not all be taken yet.
                 ' GND is never put on it.
-                If nextNodes.Exists(Function(x) x = follwingNode) = False AndAlso follwingNode <> "GND" Then nextNodes.Add(follwingNode)
+                If nextNodes.Exists(Function(x) x = followingNode) = False AndAlso followingNode <> "GND" Then nextNodes.Add(followingNode)
 
             Next
 
-            ' With no branch touching lastNode, follwingNode stays empty, no branch matches it
+            ' With no branch touching lastNode, followingNode stays empty, no branch matches it
             ' below, and the walk backtracks.
-            lastNode = follwingNode
+            lastNode = followingNode
 
             ' Backtrack: drop nodes with no remaining branches from the stack and resume at the
             ' most recent node still pending.
@@ -174,7 +174,7 @@ Public Class PowerNetwork
     ''' Get Z1 matrix
     ''' </summary>
     ''' <returns>Impedance matrix of the power network</returns>
-    Public Function GetMatrixSecPossitive() As ImpedanceMatrix
+    Public Function GetMatrixSecPositive() As ImpedanceMatrix
         If _branchs Is Nothing Then
             Return Nothing
         Else
@@ -247,7 +247,7 @@ Public Class PowerNetwork
         If _branchs Is Nothing Then Return
 
         ' Z0 is built on its own node order (_z0.Nodes); Nodes keeps the order of Z1 and Z2.
-        GetMatrixSecPossitive()
+        GetMatrixSecPositive()
         GetMatrixSecNegative()
         GetMatrixSecZero()
     End Sub
@@ -762,7 +762,7 @@ Public Class PowerNetwork
     ''' <param name="Zf">Impedance of fault (Ohm)</param>
     ''' <returns>Matrix of voltage phase noded</returns>
     Public Function U_FaultPhasePhase(node_name As String, Zf As Complex32) As DenseMatrix
-        Return U_FaulPhasePhase(GetNodeIndex(node_name), Zf)
+        Return U_FaultPhasePhase(GetNodeIndex(node_name), Zf)
     End Function
     ''' <summary>
     ''' U_FaultPhasePhase - Calculate the voltages phase at power network at fault phase to phase
@@ -770,7 +770,7 @@ Public Class PowerNetwork
     ''' <param name="q">Index of fault node</param>
     ''' <param name="Zf">Impedance of fault (Ohm)</param>
     ''' <returns>Matrix of voltage phase noded</returns>
-    Public Function U_FaulPhasePhase(q As Integer, Zf As Complex32) As DenseMatrix
+    Public Function U_FaultPhasePhase(q As Integer, Zf As Complex32) As DenseMatrix
         Return matA * U_Sec_FaultPhasePhase(q, Zf)
     End Function
 
@@ -889,7 +889,7 @@ Public Class PowerNetwork
     ''' </summary>
     ''' <param name="i">Index of node</param>
     ''' <param name="Ia">Matrix of seq-currents injections to node (usually one phase fault currents)</param>
-    ''' <returns>Machinem of sequences voltages to node</returns>
+    ''' <returns>Matrix of sequence voltages to node</returns>
     Public Function U_Sec_Node(i As Integer, q As Integer, Ia As DenseMatrix) As DenseMatrix
         Try
             Dim r As Integer = _z0.Nodes.FindIndex(Function(x) x.name = Nodes(q).name)
@@ -911,7 +911,7 @@ Public Class PowerNetwork
     ''' </summary>
     ''' <param name="i">Name of first node</param>
     ''' <param name="Ia">Matrix of seq-currents injections to node (usually one phase fault currents)</param>
-    ''' <returns>Machinem of sequences voltages to node</returns>
+    ''' <returns>Matrix of sequence voltages to node</returns>
     Public Function U_Sec_Node(i As String, q As String, Ia As DenseMatrix) As DenseMatrix
         Return U_Sec_Node(GetNodeIndex(i), GetNodeIndex(q), Ia)
     End Function
@@ -921,7 +921,7 @@ Public Class PowerNetwork
     ''' </summary>
     ''' <param name="i">Index of node</param>
     ''' <param name="Ia">Matrix of seq-currents injections to node (usually one phase fault currents)</param>
-    ''' <returns>Machinem of phase voltages to node</returns>
+    ''' <returns>Matrix of phase voltages to node</returns>
     Public Function U_Node(i As Integer, q As Integer, Ia As DenseMatrix) As DenseMatrix
         Return matA * U_Sec_Node(i, q, Ia)
     End Function
@@ -931,7 +931,7 @@ Public Class PowerNetwork
     ''' </summary>
     ''' <param name="i">Index of node</param>
     ''' <param name="Ia">Matrix of seq-currents injections to node (usually one phase fault currents)</param>
-    ''' <returns>Machinem of phase voltages to node</returns>
+    ''' <returns>Matrix of phase voltages to node</returns>
     Public Function U_Node(i As String, q As String, Ia As DenseMatrix) As DenseMatrix
         Return U_Node(GetNodeIndex(i), GetNodeIndex(q), Ia)
     End Function
