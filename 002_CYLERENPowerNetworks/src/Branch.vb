@@ -39,7 +39,7 @@ Public Structure Branch
 
     Public Sub New(ByVal name As String, ByVal nodes As Tuple(Of Node, Node), ByVal item As PowerItem)
         Me.Name = name
-        If nodes Is Nothing Then Me.Nodes = Nothing Else Me.Nodes = nodes
+        Me.Nodes = nodes
         Me.Item = item
     End Sub
 

@@ -11,8 +11,7 @@ Public Structure Node
     ''' Each call builds a new node. Other code recognizes ground only by its name.
     ''' </summary>
     Public Shared Function GND() As Node
-        Dim gnd_node As New Node("GND")
-        Return gnd_node
+        Return New Node("GND")
     End Function
 
 End Structure

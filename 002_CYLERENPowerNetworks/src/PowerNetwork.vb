@@ -340,13 +340,11 @@ Public Class PowerNetwork
     ''' <param name="node1">First node connected to branch</param>
     ''' <param name="node2">Second node connected to branch</param>
     Public Function FindBranch(node1 As Node, node2 As Node) As Branch
-        Dim nodes As Tuple(Of Node, Node) = Tuple.Create(node1, node2)
         ' Direction matters: node1 must be the branch's first node.
         Return _branchs.Find(Function(x) x.Nodes.Item1.name = node1.name And x.Nodes.Item2.name = node2.name)
     End Function
 
     Public Function ExistsBranch(node1 As Node, node2 As Node) As Boolean
-        Dim nodes As Tuple(Of Node, Node) = Tuple.Create(node1, node2)
         Return _branchs.Exists(Function(x) x.Nodes.Item1.name = node1.name And x.Nodes.Item2.name = node2.name)
     End Function
 
@@ -412,7 +410,6 @@ Public Class PowerNetwork
         ' After this swap p holds the smaller index.
         If p > q Then
             Dim t = p
-            p = t
             p = q
             q = t
         End If
@@ -492,9 +489,7 @@ Public Class PowerNetwork
         ' Node index 0 is GND, because the tree always starts from a branch leaving GND. GND has
         ' no row in the impedance matrices, so node q sits at row and column q - 1.
         Dim z11 As Complex32 = Z1.At(q - 1, q - 1)
-        Dim iSec As DenseMatrix = DenseMatrix.OfArray(New Complex32(,) {{0}, {E / (z11 + Zf)}, {0}})
-
-        Return iSec
+        Return DenseMatrix.OfArray(New Complex32(,) {{0}, {E / (z11 + Zf)}, {0}})
     End Function
 
     ''' <summary>
@@ -514,8 +509,6 @@ Public Class PowerNetwork
     ''' <param name="Zf">Impedance of fault (Ohm)</param>
     ''' <returns>Matrix of currents phase noded</returns>
     Public Function I_FaultTriPhase(q As Integer, Zf As Complex32) As DenseMatrix
-        Dim iPha As DenseMatrix = DenseMatrix.Create(1, 3, Complex32.Zero)
-
         ' Only the positive-sequence entry is nonzero, so the three phase currents have equal
         ' magnitude: phase b is a²·I1 (240°) and phase c is a·I1 (120°).
         Return matA * I_Sec_FaultTriPhase(q, Zf)
@@ -622,8 +615,6 @@ Public Class PowerNetwork
     ''' <param name="Zf">Impedance of fault (Ohm)</param>
     ''' <returns>Matrix of currents phase noded</returns>
     Public Function I_FaultPhaseGND(q As Integer, Zf As Complex32) As DenseMatrix
-        Dim iPha As DenseMatrix = DenseMatrix.Create(1, 3, Complex32.Zero)
-
         Return matA * I_Sec_FaultPhaseGND(q, Zf)
     End Function
 
@@ -650,8 +641,7 @@ Public Class PowerNetwork
         Try
             ' Thevenin view at the fault node: only the positive network holds the source E, so U1
             ' = E - Z1·I1, while U0 = -Z0·I0 and U2 = -Z2·I2.
-            Dim uSec As DenseMatrix = DenseMatrix.OfArray(New Complex32(,) {{-Z0.At(r - 1, r - 1) * iSec.At(0, 0)}, {E - Z1.At(q - 1, q - 1) * iSec.At(1, 0)}, {-Z2.At(q - 1, q - 1) * iSec.At(2, 0)}})
-            Return uSec
+            Return DenseMatrix.OfArray(New Complex32(,) {{-Z0.At(r - 1, r - 1) * iSec.At(0, 0)}, {E - Z1.At(q - 1, q - 1) * iSec.At(1, 0)}, {-Z2.At(q - 1, q - 1) * iSec.At(2, 0)}})
         Catch
             ' On failure the prefault state is returned: E in the positive sequence and zero in
             ' the others.
@@ -725,8 +715,6 @@ Public Class PowerNetwork
     ''' <param name="Zf">Impedance of fault (Ohm)</param>
     ''' <returns>Matrix of currents phase noded</returns>
     Public Function I_FaultPhasePhase(q As Integer, Zf As Complex32) As DenseMatrix
-        Dim iPha As DenseMatrix = DenseMatrix.Create(1, 3, Complex32.Zero)
-
         Return matA * I_Sec_FaultPhasePhase(q, Zf)
     End Function
 
@@ -828,8 +816,6 @@ Public Class PowerNetwork
     ''' <param name="Zf">Impedance of fault (Ohm)</param>
     ''' <returns>Matrix of currents phase noded</returns>
     Public Function I_FaultPhasePhaseGND(q As Integer, Zf As Complex32) As DenseMatrix
-        Dim iPha As DenseMatrix = DenseMatrix.Create(1, 3, Complex32.Zero)
-
         Return matA * I_Sec_FaultPhasePhaseGND(q, Zf)
     End Function
 
